@@ -1,0 +1,78 @@
+using System.Drawing;
+
+namespace Buttons
+{
+	/// <summary>
+	/// One grid button: its picture, grid position, colour value and selection flag.
+	/// </summary>
+	public class ButtonItem
+	{
+		private Bitmap bmp;
+		private uint x;
+		private uint y;
+		private uint buttonValue;
+		private bool selected;
+
+		public uint ButtonValue
+		{
+			get
+			{
+				return buttonValue;
+			}
+			set
+			{
+				buttonValue = value;
+			}
+		}
+		
+		public Bitmap Bmp
+		{
+			get
+			{
+				return bmp;
+			}
+			set
+			{
+				bmp = value;
+			}
+		}
+
+		public bool Selected
+		{
+			get
+			{
+				return selected;
+			}
+			set
+			{
+				selected = value;
+			}
+		}
+
+		public uint X
+		{
+			get
+			{
+				return x;
+			}
+			set
+			{
+				x = value;
+			}
+		}
+
+		public uint Y
+		{
+			get
+			{
+				return y;
+			}
+			set
+			{
+				y = value;
+			}
+		}
+		
+
+	}
+}

@@ -1,0 +1,7 @@
+namespace Buttons
+{
+	/// <summary>
+	/// Raised when a game ends; arguments carry the game state.
+	/// </summary>
+	public delegate void GameEndedDelegate(object sender, ButtonsGameStateEventArgs e) ;
+}

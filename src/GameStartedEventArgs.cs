@@ -1,0 +1,7 @@
+namespace Buttons
+{
+	/// <summary>
+	/// Raised when a new game begins; arguments carry the game state.
+	/// </summary>
+	public delegate void GameStartedDelegate(object sender,ButtonsGameStateEventArgs e);
+}

@@ -1,0 +1,48 @@
+using System;
+
+namespace Buttons
+{
+    /// <summary>
+    /// Links a button to the shape that scored it; the sort order is set by CompareTo.
+    /// </summary>
+    class MatrixHitButton : IComparable
+    {
+        public ButtonItem button;
+        public MatrixHitShape hitShape;
+
+        public MatrixHitButton(ButtonItem button, MatrixHitShape hitShape)
+        {
+            this.button = button;
+            this.hitShape = hitShape;
+        }
+
+        /// <summary>
+        /// Sorts by hit type ascending, and within one type by startY then startX descending, so
+        /// the lower and further-right shapes come first. It never returns 0, so equal shapes have
+        /// no fixed order.
+        /// </summary>
+        int IComparable.CompareTo(Object obj)
+        {
+            MatrixHitButton temp = (MatrixHitButton)obj;
+            //if hit type is same compare xPos and yPos buttons
+            if(this.hitShape.hitType == temp.hitShape.hitType)
+                if(this.hitShape.startY == temp.hitShape.startY)
+                    if(this.hitShape.startX > temp.hitShape.startX)//if xPos is grater they are situated downwards and rigthwards
+                        return -1;
+                    else
+                        return 1;
+                else
+                    if(this.hitShape.startY > temp.hitShape.startY)//if yPos is grater they are situated downwards
+                        return -1;
+                    else
+                        return 1;
+
+            //else compare by hit type
+            else
+                if(this.hitShape.hitType < temp.hitShape.hitType)
+                    return -1;
+                else
+                    return 1;
+        }
+    }
+}

@@ -1,0 +1,7 @@
+namespace Buttons
+{
+	/// <summary>
+	/// Raised when the board has no moves left to make.
+	/// </summary>
+	public delegate void MatrixOutOfCombinationsDelegate(object sender, MatrixOutOfCombinationsEvantArgs e) ;
+}
