@@ -7,6 +7,29 @@ namespace Buttons
 	/// </summary>
 	public class ButtonItem
 	{
+		/// <summary>
+		/// Button colours; a button's value indexes the bitmap table directly.
+		/// </summary>
+		public enum Buttons
+		{
+			Magenta,
+			Yellow,
+			Red,
+			Cyan,
+			Blue,
+			Green,
+			Snow,
+			Aquamarine,
+			Brown,
+			Pink,
+			Gray,
+			Orange,
+			GreenYellow,
+			DarkSlateBlue,
+			Firebrick,
+			Olive
+		}
+
 		private Bitmap bmp;
 		private uint x;
 		private uint y;

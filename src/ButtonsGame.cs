@@ -41,10 +41,13 @@ namespace Buttons
 			gameState = GameState.GameStarted;
             // Zero so that the first InitNewLevel call advances to the first real level.
             level.Level = 0;
+            RaiseGameStarted(null);
         }
 
 		public void EndGame()
 		{
+			gameState = GameState.GemeOver;
+			RaiseGameEnded(null);
 		}
 
 		/// <summary>

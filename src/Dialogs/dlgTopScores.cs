@@ -137,9 +137,9 @@ namespace Buttons.Dialogs
 
         private void OpenScores()
         {
-            // CodeBase gives the folder of the running executable; the scores file lives next to
-            // it.
-            string path = Path.GetDirectoryName(Assembly.GetExecutingAssembly().GetName().CodeBase);
+            // CodeBase gives the running executable as a file: URI; its local path's folder holds
+            // the scores file.
+            string path = Path.GetDirectoryName(new Uri(Assembly.GetExecutingAssembly().GetName().CodeBase).LocalPath);
             scores_file_name = path + @"\ts.dat";
             
             if (!File.Exists(scores_file_name))
