@@ -312,9 +312,6 @@ namespace Buttons.Dialogs
                 tbName.Focus();
             }
 
-            // Disposed after use by the labels and the name box.
-            font.Dispose();
-
             // Puts OK 30 pixels below the last row and centres it across the form.
             btOK.Location = new Point((this.Width - btOK.Width) / 2, lblPositions[SCORES_COUNT - 1].Location.Y + 30);
 
