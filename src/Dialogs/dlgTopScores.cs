@@ -131,7 +131,7 @@ namespace Buttons.Dialogs
         {
             for (int score_index = 0; score_index < SCORES_COUNT; ++score_index)
             {
-                scores_list.Insert(score_index, new ScoreItem("", 0, 0));
+                scores_list.Add(new ScoreItem("", 0, 0));
             }
         }
 
