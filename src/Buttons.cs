@@ -1,5 +1,4 @@
 using System;
-using System.Drawing;
 using System.Windows.Forms;
 using Buttons.Dialogs;
 
@@ -150,6 +149,7 @@ namespace Buttons
 			this.cbSwap.Location = new System.Drawing.Point(8, 292);
 			this.cbSwap.Name = "cbSwap";
 			this.cbSwap.Size = new System.Drawing.Size(32, 32);
+			this.cbSwap.Tag = WeaponType.Swap;
 			this.cbSwap.MouseDown += new System.Windows.Forms.MouseEventHandler(this.cbWeapon_MouseDown);
 			// 
 			// cbBomb
@@ -160,6 +160,7 @@ namespace Buttons
 			this.cbBomb.Location = new System.Drawing.Point(56, 292);
 			this.cbBomb.Name = "cbBomb";
 			this.cbBomb.Size = new System.Drawing.Size(32, 32);
+			this.cbBomb.Tag = WeaponType.Bomb;
 			this.cbBomb.MouseDown += new System.Windows.Forms.MouseEventHandler(this.cbWeapon_MouseDown);
 			// 
 			// cbSwapAll
@@ -170,6 +171,7 @@ namespace Buttons
 			this.cbSwapAll.Location = new System.Drawing.Point(104, 292);
 			this.cbSwapAll.Name = "cbSwapAll";
 			this.cbSwapAll.Size = new System.Drawing.Size(32, 32);
+			this.cbSwapAll.Tag = WeaponType.SwapAll;
 			this.cbSwapAll.MouseDown += new System.Windows.Forms.MouseEventHandler(this.cbWeapon_MouseDown);
 			// 
 			// cbPause
@@ -266,18 +268,6 @@ namespace Buttons
 			controller.EndGame();
 		}
 
-		/// <summary>
-		/// Stops a running level while a menu dialog is open; returns whether it did.
-		/// </summary>
-		private bool StopForDialog()
-		{
-			if (level.level_ended || cbPause.Checked || ButtonsGame.State == GameState.GemeOver)
-				return false;
-
-			controller.StopLevel();
-			return true;
-		}
-
 		private void UpdateLabels()
 		{
 			lblLevel.Text = "Level: " + level.Level.ToString();
@@ -297,15 +287,6 @@ namespace Buttons
 					return cbSwapAll;
 			}
 		}
-
-		private WeaponType GetWeaponType(ImageCheckBox box)
-		{
-			if (box == cbSwap)
-				return WeaponType.Swap;
-			if (box == cbBomb)
-				return WeaponType.Bomb;
-			return WeaponType.SwapAll;
-		}
 		#endregion
 
 		#region Event handlers
@@ -321,8 +302,6 @@ namespace Buttons
 
 		private void OnGameEnded(object sender, ButtonsGameStateEventArgs e)
 		{
-			cbPause.IsEnabled = false;
-
 			uint score = (uint)level.game_score;
 			dlgTopScores dlgScores = new dlgTopScores();
 			if (dlgScores.IsTopScore(level.Level, score))
@@ -423,7 +402,7 @@ namespace Buttons
 		{
 			ImageCheckBox box = (ImageCheckBox)sender;
 			if (box.IsEnabled)
-				matrix.ActivateWeapon(GetWeaponType(box), box.Checked);
+				matrix.ActivateWeapon((WeaponType)box.Tag, box.Checked);
 		}
 
 		private void cbPause_MouseDown(object sender, MouseEventArgs e)
@@ -444,7 +423,10 @@ namespace Buttons
 
 		private void miNewGame_Click(object sender, EventArgs e)
 		{
-			bool stopped = StopForDialog();
+			// A running level stops while the player is asked.
+			bool stopped = !level.level_ended && !cbPause.Checked && ButtonsGame.State != GameState.GemeOver;
+			if (stopped)
+				controller.StopLevel();
 
 			dlgGameOver dlg = new dlgGameOver();
 			dlg.ShowControls(true, true, false);
@@ -459,26 +441,16 @@ namespace Buttons
 
 		private void miTopScores_Click(object sender, EventArgs e)
 		{
-			bool stopped = StopForDialog();
-
 			dlgTopScores dlg = new dlgTopScores();
 			dlg.ShowDialog();
 			dlg.Dispose();
-
-			if (stopped)
-				controller.ResumeLevel();
 		}
 
 		private void miAbout_Click(object sender, EventArgs e)
 		{
-			bool stopped = StopForDialog();
-
 			dlgAbout dlg = new dlgAbout();
 			dlg.ShowDialog();
 			dlg.Dispose();
-
-			if (stopped)
-				controller.ResumeLevel();
 		}
 
 		private void miExit_Click(object sender, EventArgs e)
