@@ -36,6 +36,7 @@ namespace Buttons
             // Stretches the source image to the client size once per resize, so painting only
             // copies a bitmap.
             Rectangle SrcRect = new Rectangle(0, 0, bmpLevelTime.Width, bmpLevelTime.Height);
+            bmpLevelTimeTemp.Dispose();
             bmpLevelTimeTemp = new Bitmap( 
                 this.ClientRectangle.Width, 
                 this.ClientRectangle.Height);
@@ -45,6 +46,7 @@ namespace Buttons
             g.Dispose();
 
             this.Invalidate();
+            base.OnResize(e);
         }
 
         protected override void OnPaint(System.Windows.Forms.PaintEventArgs e)
@@ -74,23 +76,20 @@ namespace Buttons
             g.FillRectangle( b  , r);
 
             b.Dispose();
-
-            g.Dispose();
         }
 
         public int Minimum{
             get{return min;}
             set{
-                // Sets min to 0 for a negative value and only keeps a value above max; any other
-                // value leaves min unchanged.
+                // A negative value gives 0; a value above max raises max with it.
                 if(value<0){
-                    min=0;
+                    value=0;
                     }
 
                 if(value>max){
-                    min=value;
-                    min=value;
+                    max=value;
                 }
+                min=value;
 
                 if(val<min){
                     val = min;

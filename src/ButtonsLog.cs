@@ -17,8 +17,9 @@ namespace Buttons
 
 		public ButtonsLog()
 		{
-			// The log folder sits beside the executable, taken from the assembly code base.
-			string exe_path=Path.GetDirectoryName(Assembly.GetExecutingAssembly().GetName().CodeBase);
+			// The log folder sits beside the executable; the assembly code base is a file: URI,
+			// so its local path gives the folder.
+			string exe_path=Path.GetDirectoryName(new Uri(Assembly.GetExecutingAssembly().GetName().CodeBase).LocalPath);
 			dir_name=exe_path+@"\log";
 			// One file per calendar day without zero padding, e.g. 2024_3_5__buttons.txt, so
 			// repeated runs on a day append to it.

@@ -31,16 +31,16 @@ namespace Buttons
             if(_current_dur < start_dur)
                 curr_rect = start_rect;
             else
-            if(_current_dur >= end_dur)
+            if(_current_dur >= end_dur){
                 curr_rect = end_rect;
+                is_dropped = true;
+            }
             else{
                 // Straight-line move; with a window of 100 to 300 and a 40 pixel drop, time 200
                 // gives start Y plus 20. end_dur must be above start_dur.
                 curr_rect.Y = start_rect.Y + (int)((double)(_current_dur - start_dur)/(double)(end_dur - start_dur)*(end_rect.Y - start_rect.Y));
                 if(curr_rect.Y >= end_rect.Y){//above target
                     curr_rect.Y = end_rect.Y;
-                    // Only this branch sets IsDropped, so reaching end_rect through the end-time
-                    // branch above leaves the flag unchanged.
                     is_dropped = true;
                 }
             }

@@ -57,7 +57,7 @@ namespace Buttons
 
 			Graphics g = e.Graphics;   
 
-            Bitmap temp_bmp = new Bitmap(10,10);
+            Bitmap temp_bmp;
             //determine which bitmap to use
             if(enabled)//if enabled
                 if(isChecked)//if checked
@@ -75,8 +75,6 @@ namespace Buttons
             else{
                 g.DrawRectangle(new Pen(Color.Gray), ClientRectangle);
             }
-
-            g.Dispose();
 		}
     
 		protected override void OnMouseDown(System.Windows.Forms.MouseEventArgs e)

@@ -586,6 +586,10 @@ namespace Buttons
 					{
 						// The selection is emptied before the hits are processed, so the list is
 						// clear for the next pick.
+						first.Selected = false;
+						RaiseItemsSelected(first);
+						second.Selected = false;
+						RaiseItemsSelected(second);
 						selectedButtons.RemoveAt(1);
 						selectedButtons.RemoveAt(0);			
 						

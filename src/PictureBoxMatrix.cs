@@ -61,6 +61,9 @@ namespace Buttons
 
 		private void SetBitmaps()
 		{
+			foreach (Bitmap bmpOld in bmpButtons)
+				if (bmpOld != null)
+					bmpOld.Dispose();
 			bmpButtons[(int)ButtonItem.Buttons.Magenta] = GetBitmap(Color.Magenta ,cellSize);
 			bmpButtons[(int)ButtonItem.Buttons.Yellow] = GetBitmap( Color.Yellow,cellSize);
 			bmpButtons[(int)ButtonItem.Buttons.Red] = GetBitmap(Color.Red ,cellSize);
@@ -171,6 +174,13 @@ namespace Buttons
 			//unselect
 			first.Selected = false;
 			second.Selected = false;
+
+			firstGr.Dispose();
+			secondGr.Dispose();
+			firstBmp.Dispose();
+			secondBmp.Dispose();
+			pen.Dispose();
+			g.Dispose();
 		}
 		private void  OnDrawSelection(object sender, MatrixItemsSelectedEventArgs e)
 		{
@@ -192,11 +202,13 @@ namespace Buttons
 				// The width and height are reduced by the pen width so the frame stays inside the
 				// cell and does not overlap the neighbouring cell.
 				g.DrawRectangle(new Pen(Color.GreenYellow, SEL_REC_WIDTH), rect.Left, rect.Top, rect.Width-SEL_REC_WIDTH, rect.Height-SEL_REC_WIDTH);
+				g.Dispose();
 				return;
 			}
 			// On deselection the button image is redrawn over the cell, which erases the frame
 			// drawn earlier.
 			g.DrawImage(GetBitmap(button.ButtonValue), rectMatrix[button.X,button.Y].Left,rectMatrix[button.X,button.Y].Top);
+			g.Dispose();
 		}
 				
 		private void DrawPause(Graphics g)
@@ -210,8 +222,10 @@ namespace Buttons
 			g.FillRectangle(new SolidBrush(Color.Black), this.ClientRectangle);
 			
 			Font fontPause = new Font(FontFamily.GenericSansSerif ,14, FontStyle.Bold);
-			g.DrawString("PAUSED...", fontPause, new SolidBrush(Color.Lime),this.ClientRectangle, format);
-			
+			Brush brushPause = new SolidBrush(Color.Lime);
+			g.DrawString("PAUSED...", fontPause, brushPause,this.ClientRectangle, format);
+			brushPause.Dispose();
+			fontPause.Dispose();
 		}
 
 		/// <summary>
@@ -316,6 +330,7 @@ namespace Buttons
 				bmpSource = ButtonsPics.Snow;
 
 			g.DrawImage(bmpSource,new Rectangle(0,0,bmpVal.Width,bmpVal.Height),new Rectangle(0,0, bmpSource.Width, bmpSource.Height),GraphicsUnit.Pixel);
+			g.Dispose();
 			return bmpVal;
 		}
 
@@ -394,6 +409,8 @@ namespace Buttons
 			format.LineAlignment = StringAlignment.Center;
 
 			g.DrawString("NO MORE COMBINATIONS", font, brush ,rect, format);
+			brush.Dispose();
+			font.Dispose();
 		}
 
 		private void DrawPossibleCombination( Graphics g)
@@ -584,6 +601,7 @@ namespace Buttons
 			drawGraphics.DrawImage(bitmap,startRect,endRect,GraphicsUnit.Pixel);
 
 			g.Dispose();
+			bitmap.Dispose();
 			drawGraphics.Dispose();
 		}
 
@@ -801,6 +819,7 @@ namespace Buttons
 
 				// and move it:
 				g.DrawImage(newBitmap,dropRect,moveRect,GraphicsUnit.Pixel);
+				newBitmap.Dispose();
 				// then draw 
 				startRect = new Rectangle(rectMatrix[startX,matrix.Rows-1].Left,
 					rectMatrix[startX,matrix.Rows-1].Top,(int)(endX-startX+1)*cellSize.Width,(int)(matrix.Rows - startY-1)*cellSize.Height);			
@@ -834,6 +853,7 @@ namespace Buttons
 			}
 			
 			g.Dispose();
+			bitmap.Dispose();
 			drawGraphics.Dispose();
 		}
 		/// <summary>
@@ -972,6 +992,7 @@ namespace Buttons
 
 			// and move it:
 			g.DrawImage(newBitmap,dropRect,moveRect,GraphicsUnit.Pixel);
+			newBitmap.Dispose();
 			// then draw 			
 			startRect = new Rectangle(rectMatrix[startX,matrix.Rows-1].Left,
 				rectMatrix[startX,matrix.Rows-1].Top,(int)(endX-startX+1)*cellSize.Width,(int)(matrix.Rows - endY)*cellSize.Height);			
@@ -1032,12 +1053,13 @@ namespace Buttons
 				time = System.Environment.TickCount - beginTime;
 			}//while
 			// last step was some time skipped and whole matrix wasn't dropped - dropping remaining
-			startRect.Height = (int)(matrix.Rows - endY)*cellSize.Height;
+			startRect.Height = (int)(matrix.Rows - startY)*cellSize.Height;
 			endRect.Height = startRect.Height;
 			endRect.Y = 1*cellSize.Height;
 			drawGraphics.DrawImage(bitmap,startRect,endRect,GraphicsUnit.Pixel);
 		
 			g.Dispose();
+			bitmap.Dispose();
 			drawGraphics.Dispose();
 		}
 		/// <summary>
@@ -1214,7 +1236,10 @@ namespace Buttons
 			
 			drawGraphics.DrawImage(bitmap,point.X,point.Y);
 
+			gOnlyScores.Dispose();
+			bitmapWithOnlyScores.Dispose();
 			g.Dispose();
+			bitmap.Dispose();
 			drawGraphics.Dispose();
 		}
 		
@@ -1223,6 +1248,7 @@ namespace Buttons
 			// The size is fixed at 7 whatever the score.
 			float size = 7;
 			Font newFont = new Font(FontFamily.GenericSansSerif,size,FontStyle.Regular);
+			scoreFont.Dispose();
 			scoreFont = newFont;
 			return newFont;
 		}

@@ -36,8 +36,8 @@ namespace Buttons
             public dlgGameOver(bool show_cancel)
             {
                 InitializeComponent();
-                // Called directly so the layout is right before the dialog is first shown; the
-                // show_cancel argument is not used and the flags keep their default of true.
+                bCancelButton = show_cancel;
+                // Called directly so the layout is right before the dialog is first shown.
                 OnResize(null);
             }
 

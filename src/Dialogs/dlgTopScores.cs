@@ -247,8 +247,8 @@ namespace Buttons.Dialogs
 
 
         /// <summary>
-        /// Builds the table rows each time the form is activated; every row is 18 pixels below the
-        /// last, starting 25 pixels under the caption.
+        /// Builds the table rows anew, in place of the last ones, each time the form is activated;
+        /// every row is 18 pixels below the last, starting 25 pixels under the caption.
         /// </summary>
         private void OnActivated(object sender, EventArgs e)
         {
@@ -260,6 +260,7 @@ namespace Buttons.Dialogs
 
             for (int score_index = 0; score_index < SCORES_COUNT; ++score_index)
             {
+                this.Controls.Remove(lblPositions[score_index]);
                 lblPositions[score_index] = new Label();
                 lblPositions[score_index].Location = new System.Drawing.Point(10, heightPosition + score_index * 18);
                 lblPositions[score_index].Size = new System.Drawing.Size(30, 20);
@@ -270,15 +271,17 @@ namespace Buttons.Dialogs
                 lblPositions[score_index].Font = font;
                 this.Controls.Add(lblPositions[score_index]);
 
+                this.Controls.Remove(lblNames[score_index]);
                 lblNames[score_index] = new Label();
                 lblNames[score_index].Location = new System.Drawing.Point(50, heightPosition + score_index * 18);
                 lblNames[score_index].Size = new System.Drawing.Size(100, 20);
                 lblNames[score_index].ForeColor = Color.Lime;
                 lblNames[score_index].Name = "lblNames" + score_index.ToString();
                 lblNames[score_index].Text = scores_list[score_index].name;
-                lblPositions[score_index].Font = font;
+                lblNames[score_index].Font = font;
                 this.Controls.Add(lblNames[score_index]);
 
+                this.Controls.Remove(lblLevel[score_index]);
                 lblLevel[score_index] = new Label();
                 lblLevel[score_index].Location = new System.Drawing.Point(160, heightPosition + score_index * 18);
                 lblLevel[score_index].Size = new System.Drawing.Size(20, 20);
@@ -286,9 +289,10 @@ namespace Buttons.Dialogs
                 lblLevel[score_index].Name = "lblLevel" + score_index.ToString();
                 lblLevel[score_index].TabIndex = 3;
                 lblLevel[score_index].Text = scores_list[score_index].level.ToString();
-                lblPositions[score_index].Font = font;
+                lblLevel[score_index].Font = font;
                 this.Controls.Add(lblLevel[score_index]);
 
+                this.Controls.Remove(lblScore[score_index]);
                 lblScore[score_index] = new Label();
                 lblScore[score_index].Location = new System.Drawing.Point(190, heightPosition + score_index * 18);
                 lblScore[score_index].Size = new System.Drawing.Size(100, 20);
@@ -296,7 +300,7 @@ namespace Buttons.Dialogs
                 lblScore[score_index].Name = "lblScore" + score_index.ToString();
                 lblScore[score_index].TabIndex = 3;
                 lblScore[score_index].Text = scores_list[score_index].score.ToString();
-                lblPositions[score_index].Font = font;
+                lblScore[score_index].Font = font;
                 this.Controls.Add(lblScore[score_index]);             
             }
 
@@ -306,7 +310,8 @@ namespace Buttons.Dialogs
                 // in place.
                 tbName.Location = new Point(lblNames[insert_index].Location.X, lblNames[insert_index].Location.Y);
                 tbName.Size = new Size(lblNames[insert_index].Size.Width, lblNames[insert_index].Size.Height);
-                tbName.SelectedText = "Unknown";
+                if (tbName.Text.Length == 0)
+                    tbName.SelectedText = "Unknown";
                 tbName.Font = font;
                 tbName.Visible = true;
                 tbName.Focus();

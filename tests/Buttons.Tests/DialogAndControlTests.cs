@@ -1,3 +1,4 @@
+using System;
 using System.Collections;
 using System.Drawing;
 using System.IO;
@@ -97,6 +98,41 @@ namespace Buttons.Tests
             Assert.Equal(new uint[] { 1, 2 }, new[] { order[1].startY, order[1].startX });
             Assert.Equal(new uint[] { 1, 4 }, new[] { order[2].startY, order[2].startX });
             Assert.Equal(3u, order[3].startY);
+
+            // Two buttons of one shape: a fixed order either way, and a key equal to itself.
+            MatrixHitShape shape = new MatrixHitShape(HitType.ThreeInRow, 2, 1, 4, 1);
+            IComparable left = new MatrixHitButton(new ButtonItem { X = 2, Y = 1 }, shape);
+            IComparable right = new MatrixHitButton(new ButtonItem { X = 3, Y = 1 }, shape);
+            Assert.Equal(-left.CompareTo(right), right.CompareTo(left));
+            Assert.Equal(0, left.CompareTo(left));
+        }
+
+        [Fact]
+        public void TheTimeBarTakesAMinimumBelowItsMaximum()
+        {
+            ButtonsLevelTimeProgressBar bar = new ButtonsLevelTimeProgressBar();
+            bar.Maximum = 90;
+            bar.Minimum = 30;
+            Assert.Equal(30, bar.Minimum);
+            Assert.Equal(30, bar.Value);
+            bar.Minimum = 120;
+            Assert.Equal(new[] { 120, 120 }, new[] { bar.Minimum, bar.Maximum });
+        }
+
+        [Fact]
+        public void AnEnabledLogIsWrittenInTheLogFolderBesideTheProgram()
+        {
+            ButtonsLog log = new ButtonsLog();
+            log.Enabled = true;
+            // A folder it can't make is only reported in a message box.
+            Assert.Empty(Board.Answering(f => DialogResult.OK, log.Open));
+            string line = "log line " + Guid.NewGuid();
+            log.AddString(line);
+            log.Close();
+
+            DateTime now = DateTime.Now;
+            string file = Path.Combine(Path.GetDirectoryName(Board.ScoresFile), "log", now.Year + "_" + now.Month + "_" + now.Day + "__buttons.txt");
+            Assert.Contains(line, File.ReadAllText(file));
         }
 
         [Fact]
@@ -109,7 +145,9 @@ namespace Buttons.Tests
 
             Assert.Equal(0, drop.GetRect(50).Y);
             Assert.Equal(20, drop.GetRect(200).Y);
+            Assert.False(drop.IsDropped);
             Assert.Equal(40, drop.GetRect(300).Y);
+            Assert.True(drop.IsDropped);
 
             drop.IsScore = true;
             Assert.Equal(0, drop.GetRect(200).Y);

@@ -278,6 +278,8 @@ namespace Buttons.Tests
             Assert.Equal(new[] { U(2, 2), U(2, 4), U(3, 4), U(4, 3), U(4, 6), U(4, 8), U(5, 3) },
                 Cells(m, 2, 2, 2, 3, 3, 3, 4, 3, 4, 5, 4, 7, 5, 3));
             Assert.True(Board.At(m, 3, 15) < 6);
+            Assert.False(m.GetButtonItem(4, 4).Selected || m.GetButtonItem(4, 3).Selected);
+            Assert.True(m.SelectButton(4, 4));
         }
 
         [Fact]
