@@ -310,8 +310,11 @@ namespace Buttons.Dialogs
                 // in place.
                 tbName.Location = new Point(lblNames[insert_index].Location.X, lblNames[insert_index].Location.Y);
                 tbName.Size = new Size(lblNames[insert_index].Size.Width, lblNames[insert_index].Size.Height);
+                // The placeholder goes in only once; a later activation keeps what was typed.
                 if (tbName.Text.Length == 0)
+                {
                     tbName.SelectedText = "Unknown";
+                }
                 tbName.Font = font;
                 tbName.Visible = true;
                 tbName.Focus();
