@@ -35,7 +35,7 @@ namespace Buttons
 
         public double level_time;         //level time in milliseconds
         public double overpast_time;
-        private DateTime temp_time;
+        private DateTime reference_time;
         private bool submitted;             //level status set when user has enough score to complete the level
                                             //this flag is not set as false if the time in level expires
         private bool time_expired;          //level status set then level time expires before all buttons where scored
@@ -45,13 +45,13 @@ namespace Buttons
 
         public event LevelTimeElapsedDelegate LevelTimeElapsed;
         public event LevelEndedDelegate LevelEnded;
-        Timer levelTimer2 = new Timer();
+        Timer levelTimer = new Timer();
         
         //constructor
         public ButtonsGameLevel()
         {
-            levelTimer2.Enabled = false;
-            levelTimer2.Tick += new EventHandler(OnlevelTimer);
+            levelTimer.Enabled = false;
+            levelTimer.Tick += new EventHandler(OnlevelTimer);
         }
 
         public uint GetShapeButtonScore(HitType hitType)
@@ -151,21 +151,21 @@ namespace Buttons
         public void Start()
         {
             // Resets the reference time so the pause before Start is not counted as played time.
-            temp_time = System.DateTime.Now;
+            reference_time = System.DateTime.Now;
             level_ended = false;
-            levelTimer2.Enabled = true;
+            levelTimer.Enabled = true;
         }
 
         public void Stop()
         {
-            levelTimer2.Enabled = false;    
+            levelTimer.Enabled = false;    
         }
 
         public void Resume()
         {
             // Moves the reference time to now so the time spent stopped is not counted.
-            temp_time = System.DateTime.Now;
-            levelTimer2.Enabled = true;
+            reference_time = System.DateTime.Now;
+            levelTimer.Enabled = true;
         }
 
         //public methods
@@ -208,7 +208,7 @@ namespace Buttons
             
             // The timer ticks every 200 ms, so the time bar and the expiry check move in 0.2 s
             // steps.
-            levelTimer2.Interval = 200;
+            levelTimer.Interval = 200;
         }
 
         public void UpdateScore(MatrixHitShape hitShape)
@@ -260,9 +260,9 @@ namespace Buttons
                 // Reading this property adds the time since the last reading, so each read moves
                 // the clock forward and must not run while the level is stopped.
                 System.DateTime curr = System.DateTime.Now;
-                System.TimeSpan diff = curr - temp_time;
+                System.TimeSpan diff = curr - reference_time;
                 overpast_time += diff.TotalMilliseconds;
-                temp_time = curr;
+                reference_time = curr;
 
                 return overpast_time;
             }
@@ -299,17 +299,17 @@ namespace Buttons
                         submitted = true;
 
                     if(submitted){
-                        levelTimer2.Enabled = false;
+                        levelTimer.Enabled = false;
                         RaiseLevelEnded(LevelEndedEventArgs.LevelResult.Submitted);
                     }
 
                     if(time_expired){
-                        levelTimer2.Enabled = false;
+                        levelTimer.Enabled = false;
                         RaiseLevelEnded(LevelEndedEventArgs.LevelResult.TimeExpired);
                     }
 
                     if(out_of_combinations){
-                        levelTimer2.Enabled = false;
+                        levelTimer.Enabled = false;
                         RaiseLevelEnded(LevelEndedEventArgs.LevelResult.OutOfCombinations);
                     }                    
                 }
@@ -336,16 +336,16 @@ namespace Buttons
             DateTime curr = System.DateTime.Now;
             // Time is summed in steps from the last tick, so a late tick still counts its real
             // elapsed time.
-            TimeSpan diff = curr - temp_time;
+            TimeSpan diff = curr - reference_time;
             overpast_time += diff.TotalMilliseconds;
 
             if(overpast_time <= level_time){
-                temp_time = curr;
+                reference_time = curr;
                 RaiseLevelTimeElapsed(new LevelTimeEventArgs(overpast_time, level_time));
             }
             else{//level time elapsed - raise LevelEnded event
                 time_expired = true;
-                levelTimer2.Enabled = false;
+                levelTimer.Enabled = false;
                 // While ending is held off, time_expired stays set and the EndEnabled setter
                 // raises the event later.
                 if(this.EndEnabled)

@@ -36,9 +36,9 @@ namespace Buttons
 		}
 	}
 
-	public class MatrixOutOfCombinationsEvantArgs : EventArgs
+	public class MatrixOutOfCombinationsEventArgs : EventArgs
 	{
-		public MatrixOutOfCombinationsEvantArgs()
+		public MatrixOutOfCombinationsEventArgs()
 		{
 		}
 	}
@@ -273,7 +273,7 @@ namespace Buttons
 			}
 		}
 
-		private bool IsWeaponActiated(WeaponType weapon_type)
+		private bool IsWeaponActivated(WeaponType weapon_type)
 		{
 			foreach(ButtonsWeapon weapon in weapons)
 			{
@@ -286,9 +286,9 @@ namespace Buttons
 		}
 
 		
-		private static bool FindActivated(ButtonsWeapon wepon)
+		private static bool FindActivated(ButtonsWeapon weapon)
         {
-			if (wepon.activated == true)
+			if (weapon.activated == true)
 			{
 				return true;
 			};
@@ -478,7 +478,7 @@ namespace Buttons
 			level.EndEnabled = false;
 			
 			//do search for bombs if BOMB weapon exists
-			if(IsWeaponActiated(WeaponType.Bomb))
+			if(IsWeaponActivated(WeaponType.Bomb))
 			{
 				UpdateRemoveWeapon(WeaponType.Bomb);
 				
@@ -503,7 +503,7 @@ namespace Buttons
 			}
 
 			//do swapall
-			if(IsWeaponActiated(WeaponType.SwapAll))
+			if(IsWeaponActivated(WeaponType.SwapAll))
 			{
 				UpdateRemoveWeapon(WeaponType.SwapAll);
 
@@ -534,7 +534,7 @@ namespace Buttons
 				ButtonItem first = (ButtonItem)selectedButtons[0];
 				ButtonItem second = (ButtonItem)selectedButtons[1];
 
-				bool bSwapWeapon = IsWeaponActiated(WeaponType.Swap);
+				bool bSwapWeapon = IsWeaponActivated(WeaponType.Swap);
 				
 				// An active Swap weapon lets the two buttons trade places even if they are not
 				// neighbours. It is used up even when the swap makes no shape, and in that case
@@ -1145,9 +1145,9 @@ namespace Buttons
 
 						SwitchButtons(first, second);
 						MatrixHitShape hitShapeFirst = HitCheck(first);
-						MatrixHitShape hitShappeSecond = HitCheck(second);
+						MatrixHitShape hitShapeSecond = HitCheck(second);
 						if(hitShapeFirst.hitType != HitType.Nothing ||
-							hitShappeSecond.hitType != HitType.Nothing)
+							hitShapeSecond.hitType != HitType.Nothing)
 						{
 							possibleCombination.Add(first);
 							possibleCombination.Add(second);
@@ -1164,9 +1164,9 @@ namespace Buttons
 						ButtonItem second = GetButtonItem(j, i + 1);
 						SwitchButtons(first, second);
 						MatrixHitShape hitShapeFirst = HitCheck(first);
-						MatrixHitShape hitShappeSecond = HitCheck(second);
+						MatrixHitShape hitShapeSecond = HitCheck(second);
 						if(hitShapeFirst.hitType != HitType.Nothing ||
-							hitShappeSecond.hitType != HitType.Nothing)
+							hitShapeSecond.hitType != HitType.Nothing)
 						{
 							possibleCombination.Add(first);
 							possibleCombination.Add(second);

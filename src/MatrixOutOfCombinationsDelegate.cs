@@ -3,5 +3,5 @@ namespace Buttons
 	/// <summary>
 	/// Raised when the board has no moves left to make.
 	/// </summary>
-	public delegate void MatrixOutOfCombinationsDelegate(object sender, MatrixOutOfCombinationsEvantArgs e) ;
+	public delegate void MatrixOutOfCombinationsDelegate(object sender, MatrixOutOfCombinationsEventArgs e) ;
 }

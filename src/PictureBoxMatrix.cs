@@ -916,19 +916,19 @@ namespace Buttons
 			
 			//unvisible:
 			Rectangle unvisibleRect;
-			for( int i2 = 0; i2 <= 2; i2++)
+			for( int vis = 0; vis <= 2; vis++)
 			{
 				// This blanks and scores the horizontal arm in the strip (row 1 from the bottom),
 				// so it falls in showing the score.
-				unvisibleRect = new Rectangle(i2*cellSize.Width,(int)nHeight-(2)*cellSize.Height,cellSize.Width,cellSize.Height);
+				unvisibleRect = new Rectangle(vis*cellSize.Width,(int)nHeight-(2)*cellSize.Height,cellSize.Width,cellSize.Height);
 				g.FillRectangle( new SolidBrush(Color.Black),unvisibleRect);
 				//draw score
 				DrawScore(g, score, unvisibleRect);
 			}
 			Rectangle unvisibleRect2;
-			for( int i3 = 0; i3 <= 2; i3++)
+			for( int vis = 0; vis <= 2; vis++)
 			{
-				unvisibleRect2 = new Rectangle(1*cellSize.Width,(int)nHeight-(i3+1)*cellSize.Height,cellSize.Width,cellSize.Height);
+				unvisibleRect2 = new Rectangle(1*cellSize.Width,(int)nHeight-(vis+1)*cellSize.Height,cellSize.Width,cellSize.Height);
 				g.FillRectangle( new SolidBrush(Color.Black),unvisibleRect2);
 				//draw score
 				DrawScore(g, score , unvisibleRect2);
@@ -1136,16 +1136,16 @@ namespace Buttons
 						uint aboveScores = lenScore;
 						_dropButton[x,y].IsScore = false;
 
-						Rectangle endRect2 = new Rectangle(
+						Rectangle endRect = new Rectangle(
 							(int)x*cellSize.Width,
 							(int)((long)nHeight - ((long)y+1-aboveScores)*cellSize.Height),
 							cellSize.Width,
 							cellSize.Height
 							);
-						_dropButton[x,y].EndRect = endRect2;
+						_dropButton[x,y].EndRect = endRect;
 						// A negative top means the button still ends above the visible grid. It is
 						// animated while falling, but it is not drawn in the final frame.
-						if (endRect2.Y < 0)
+						if (endRect.Y < 0)
 							_dropButton[x,y].IsDropped = true;
 						
 
