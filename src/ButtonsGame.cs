@@ -9,8 +9,8 @@ namespace Buttons
     /// </summary>
     internal class ButtonsGame : IGameController
     {
-        private const uint ROWS_DEFAULT = 8;
-		private const uint COLUMNS_DEFAULT = 8;
+        internal const uint ROWS_DEFAULT = 8;
+		internal const uint COLUMNS_DEFAULT = 8;
 		private const uint MAX_VALUES = 6;
 		public Buttons buttons;
         public Matrix matrix;

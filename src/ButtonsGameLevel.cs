@@ -112,7 +112,7 @@ namespace Buttons
             else
             {
                 // Whole seconds only: 1999 ms left counts as 1 second.
-                return level * BONUS_PER_SECOND * (uint)((level_time - overpast_time)/(double)1000);
+                return level * BONUS_PER_SECOND * (uint)((level_time - overpast_time)/1000);
             }
         }
 
@@ -178,8 +178,8 @@ namespace Buttons
             if(level == 1)
                 game_score = 0;
 
-            rows = 8; 
-            columns = 8;
+            rows = ButtonsGame.ROWS_DEFAULT; 
+            columns = ButtonsGame.COLUMNS_DEFAULT;
             // One extra colour every 5 levels: levels 1-4 use 6, levels 5-9 use 7.
             types_count = 6 + level/5;
 

@@ -38,7 +38,7 @@ namespace Buttons
             else{
                 // Straight-line move; with a window of 100 to 300 and a 40 pixel drop, time 200
                 // gives start Y plus 20. end_dur must be above start_dur.
-                curr_rect.Y = start_rect.Y + (int)((double)(_current_dur - start_dur)/(double)(end_dur - start_dur)*(end_rect.Y - start_rect.Y));
+                curr_rect.Y = start_rect.Y + (int)((_current_dur - start_dur)/(end_dur - start_dur)*(end_rect.Y - start_rect.Y));
                 if(curr_rect.Y >= end_rect.Y){//above target
                     curr_rect.Y = end_rect.Y;
                     is_dropped = true;

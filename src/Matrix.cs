@@ -670,8 +670,7 @@ namespace Buttons
 				// combinations.
 				if(level.level_ended == false)
 				{
-					ArrayList tmp = GetPossibleCombination(); //check for possible combination of buttons
-					if(tmp.Count == 0)
+					if(GetPossibleCombination().Count == 0) //check for possible combination of buttons
 						level.OutOfCombinations = true;
 				}
 			}	

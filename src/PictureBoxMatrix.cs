@@ -154,32 +154,15 @@ namespace Buttons
 			ButtonItem second = e.second;
 
 			Graphics g = this.CreateGraphics();
-			int tick = System.Environment.TickCount;
-			Pen pen = new Pen( Color.GreenYellow,3);
-			// create some bitmaps for double buffering
-			Bitmap firstBmp = new Bitmap( cellSize.Width,cellSize.Height);
-			Bitmap secondBmp = new Bitmap( cellSize.Width,cellSize.Height);
-			Graphics firstGr = Graphics.FromImage(firstBmp);
-			Graphics secondGr = Graphics.FromImage(secondBmp);
-			firstGr.FillRectangle(new SolidBrush(Color.Black),0,0,cellSize.Width,cellSize.Height);
-			
-			//switch values
-			uint secondVal = second.ButtonValue;
-			uint firstVal = first.ButtonValue;
 
-			// and draw buttons
-			g.DrawImage( GetBitmap(firstVal),rectMatrix[first.X, first.Y].Left,rectMatrix[first.X, first.Y].Top);
-			g.DrawImage( GetBitmap(secondVal),rectMatrix[second.X, second.Y].Left,rectMatrix[second.X, second.Y].Top);
+			// draw the switched buttons
+			g.DrawImage( GetBitmap(first.ButtonValue),rectMatrix[first.X, first.Y].Left,rectMatrix[first.X, first.Y].Top);
+			g.DrawImage( GetBitmap(second.ButtonValue),rectMatrix[second.X, second.Y].Left,rectMatrix[second.X, second.Y].Top);
 
 			//unselect
 			first.Selected = false;
 			second.Selected = false;
 
-			firstGr.Dispose();
-			secondGr.Dispose();
-			firstBmp.Dispose();
-			secondBmp.Dispose();
-			pen.Dispose();
 			g.Dispose();
 		}
 		private void  OnDrawSelection(object sender, MatrixItemsSelectedEventArgs e)
@@ -499,7 +482,7 @@ namespace Buttons
 
 			nWidth = (uint)((endX - startX + 1)*cellSize.Width);
 			// top line and dropped elements
-			rows = (uint)(matrix.Rows -(endY+1) + (endY-startY+1));
+			rows = matrix.Rows -(endY+1) + (endY-startY+1);
 			nHeight = (uint)(rows*cellSize.Height);
 
 			// create bitmap to double buffering
@@ -572,7 +555,6 @@ namespace Buttons
 
 			//first step
 			drawGraphics.DrawImage(bitmap,startRect,endRect,GraphicsUnit.Pixel);
-			int rectHeight = 0;
 			// start dropping
 			uint duration = (endY - startY+1)*drop_speed;			
 			int start = System.Environment.TickCount;
@@ -580,11 +562,10 @@ namespace Buttons
 			while (time < duration)
 			{
 				Application.DoEvents();
-				rectHeight++;
 								
 				// The position is derived from elapsed ticks, not frame count, so the speed does
 				// not depend on how fast frames are drawn.
-				dY = (int)(((double)time/(double)duration)*(double)endRectHeight);
+				dY = (int)(time/duration*endRectHeight);
 
 				startRect.Height = startRectHeight + dY;
 				endRect.Height = startRect.Height;
@@ -618,7 +599,7 @@ namespace Buttons
 			
 			nWidth = (uint)((endX - startX + 1)*cellSize.Width);
 			// top line and dropped elements
-			rows = (uint)(matrix.Rows - startY + (endY-startY+1));
+			rows = matrix.Rows - startY + (endY-startY+1);
 			nHeight = (uint)(rows*cellSize.Height);
 
 			// create bitmap to double buffering
@@ -720,7 +701,7 @@ namespace Buttons
 				{
 					Application.DoEvents();
 
-					dY = (int)(((double)time/(double)duration)*(double)rectHeight);
+					dY = (int)(time/duration*rectHeight);
 
 					startRect.Height = startRectHeight + dY;
 					endRect.Height = startRect.Height;
@@ -754,7 +735,7 @@ namespace Buttons
 				{
 					Application.DoEvents();
 
-					dY = (int)(((double)time/(double)duration)*(double)rectHeight);
+					dY = (int)(time/duration*rectHeight);
 
 					startRect.Height = startRectHeight + dY;
 					endRect.Height = startRect.Height;
@@ -787,7 +768,7 @@ namespace Buttons
 				{
 					Application.DoEvents();
 
-					dY = (int)(((double)time/(double)duration)*(double)rectHeight);
+					dY = (int)(time/duration*rectHeight);
 
 					startRect.Height = startRectHeight + dY;
 					endRect.Height = startRect.Height;
@@ -835,7 +816,7 @@ namespace Buttons
 				{
 					Application.DoEvents();
 
-					dY = (int)(((double)time/(double)duration)*(double)rectHeight);
+					dY = (int)(time/duration*rectHeight);
 
 					startRect.Height = startRectHeight + dY;
 					endRect.Height = startRect.Height;
@@ -869,7 +850,7 @@ namespace Buttons
 			
 			nWidth = (uint)((endX - startX + 1)*cellSize.Width);
 			// top line and dropped elements
-			rows = (uint)(matrix.Rows - startY + (endY-startY+1));
+			rows = matrix.Rows - startY + (endY-startY+1);
 			nHeight = (uint)(rows*cellSize.Height);
 
 			// create bitmap to double buffering
@@ -962,7 +943,7 @@ namespace Buttons
 			{
 				Application.DoEvents();
 
-				dY = (int)(((double)time/(double)duration)*(double)rectHeight);
+				dY = (int)(time/duration*rectHeight);
 
 				startRect.Height = startRectHeight + dY;
 				endRect.Height = startRect.Height;
@@ -1010,7 +991,7 @@ namespace Buttons
 			{
 				Application.DoEvents();
 
-				dY = (int)(((double)time/(double)duration)*(double)rectHeight);
+				dY = (int)(time/duration*rectHeight);
 
 				startRect.Height = startRectHeight + dY;
 				endRect.Height = startRect.Height;
@@ -1042,7 +1023,7 @@ namespace Buttons
 			{
 				Application.DoEvents();
 
-				dY = (int)(((double)time/(double)duration)*(double)rectHeight);
+				dY = (int)(time/duration*rectHeight);
 
 				startRect.Height = startRectHeight + dY;
 				endRect.Height = startRect.Height;
@@ -1081,8 +1062,8 @@ namespace Buttons
 			Graphics drawGraphics = this.CreateGraphics();
 
 			// rows and columns
-			nWidth = (uint)matrix.Columns*(uint)cellSize.Width;
-			nHeight = (uint)matrix.Rows*(uint)cellSize.Height;
+			nWidth = matrix.Columns*(uint)cellSize.Width;
+			nHeight = matrix.Rows*(uint)cellSize.Height;
 			// The bitmap is drawn bottom-aligned to the client, matching rectMatrix, which is laid
 			// out from the bottom edge.
 			Point point = new Point(0,this.ClientSize.Height - (int)nHeight);
@@ -1193,13 +1174,11 @@ namespace Buttons
 			// dropping
 			uint duration = maxHeight*drop_speed;			
 			int beginTime = System.Environment.TickCount;
-			int tmpCount = 0;
 			double time = 0;
 
 			while (time < duration)
 			{
 				Application.DoEvents();
-				tmpCount++;
 				// first draw scores
 				g.DrawImage(bitmapWithOnlyScores,0,0);
 				// then draw  other buttons 

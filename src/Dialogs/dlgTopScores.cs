@@ -160,10 +160,7 @@ namespace Buttons.Dialogs
                                 // unsigned values, in the same order WriteScores writes them.
                                 for (int score_index = 0; score_index < SCORES_COUNT; ++score_index)
                                 {
-                                    string n = br.ReadString();
-                                    uint l = br.ReadUInt32();
-                                    uint s = br.ReadUInt32();
-                                    scores_list.Insert(score_index, new ScoreItem(n, l, s));
+                                    scores_list.Insert(score_index, new ScoreItem(br.ReadString(), br.ReadUInt32(), br.ReadUInt32()));
                                 }
                             }
                             catch (Exception e)
